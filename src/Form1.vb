@@ -78,7 +78,7 @@ Public Class Form1
                 ReDim data(pos - 1)
                 Dim feature As HaspFeature = HaspFeature.Default
 
-                hasp_read = New HASP.Hasp(feature)
+                hasp_read = New Hasp(feature)
                 ' The "@" is replaced by this key's id so the login and read reach only this key,
                 ' not any key present.
                 status_2 = hasp_read.Login(license_string, scope_hasp.Replace("@", hasp_i.id))
@@ -255,6 +255,50 @@ System.Diagnostics.DebuggerStepThrough(), System.CodeDom.Compiler.GeneratedCodeA
         End Get
         Set(value As hasp_infoHasp())
             Me.itemsField = value
+        End Set
+    End Property
+End Class
+
+''' <summary>
+''' One hasp element of the reply: the key's id and type and its features.
+''' </summary>
+<Serializable(), System.ComponentModel.DesignerCategory("code"), _
+System.Diagnostics.DebuggerStepThrough(), System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "2.0.50727.3038"), System.Xml.Serialization.XmlTypeAttribute(AnonymousType:=True)> _
+    Public Class hasp_infoHasp
+
+    Private idField As String
+
+    Private typeField As String
+
+    Private featureField() As hasp_infoHaspFeature
+
+    <System.Xml.Serialization.XmlAttributeAttribute()> _
+    Public Property id() As String
+        Get
+            Return Me.idField
+        End Get
+        Set(value As String)
+            Me.idField = value
+        End Set
+    End Property
+
+    <System.Xml.Serialization.XmlAttributeAttribute()> _
+    Public Property type() As String
+        Get
+            Return Me.typeField
+        End Get
+        Set(value As String)
+            Me.typeField = value
+        End Set
+    End Property
+
+    <System.Xml.Serialization.XmlElementAttribute("feature", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
+    Public Property feature() As hasp_infoHaspFeature()
+        Get
+            Return Me.featureField
+        End Get
+        Set(value As hasp_infoHaspFeature())
+            Me.featureField = value
         End Set
     End Property
 End Class
