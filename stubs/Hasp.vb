@@ -42,12 +42,15 @@ Public Class Hasp
         Catch ex As Exception
             Return HaspStatus.InvalidFormat
         End Try
+        Dim keyAttributes = wanted.SelectNodes("/haspformat/hasp/attribute/@name")
+        Dim featureAttributes = wanted.SelectNodes("/haspformat/hasp/feature/attribute/@name")
+        Dim listsFeatures = wanted.SelectSingleNode("/haspformat/hasp/feature") IsNot Nothing
         For Each key In keys
-            Dim hasp = Copy(reply, key, wanted.SelectNodes("/haspformat/hasp/attribute/@name"))
+            Dim hasp = Copy(reply, key, keyAttributes)
             reply.DocumentElement.AppendChild(hasp)
-            If wanted.SelectSingleNode("/haspformat/hasp/feature") Is Nothing Then Continue For
+            If Not listsFeatures Then Continue For
             For Each feature As XmlElement In key.SelectNodes("feature")
-                hasp.AppendChild(Copy(reply, feature, wanted.SelectNodes("/haspformat/hasp/feature/attribute/@name")))
+                hasp.AppendChild(Copy(reply, feature, featureAttributes))
             Next
         Next
         info = reply.OuterXml
