@@ -58,19 +58,12 @@ Public Class Form1
             Dim data() As Byte
             policy = CType(serializer.Deserialize(reader), hasp_info)
 
-            If Not HaspStatus.StatusOk = status Then
-
-            End If
-
             'retrieve keys + features from xml doc
             Dim h = 0
             For Each hasp_i As hasp_infoHasp In policy.Items
                 Dim status_2 As HaspStatus
                 Dim i As Integer
-                Dim format_read As String
-                Dim scope_read As String
                 Dim hasp_read As Hasp
-                Dim buffer As String
 
                 i = 0
                 Dim pos As Integer = 48 ' size info = 48
@@ -86,14 +79,6 @@ Public Class Form1
 
                 Dim my_file As HaspFile
                 my_file = hasp_read.GetFile(HaspFileId.ReadWrite)
-
-                If my_file.IsLoggedIn() = False Then
-                    Dim do_norm_read As Integer
-                    do_norm_read = 0
-
-                    do_norm_read = do_norm_read + 1
-
-                End If
 
 
                 ' Offsets below count from the start of the read-write memory.

@@ -120,13 +120,9 @@ Public Class HaspFile
 
     Public Property FilePos As Integer
 
-    Public Function IsLoggedIn() As Boolean
-        Return session.memory IsNot Nothing
-    End Function
-
     ' Copies count bytes of the key's memory, from FilePos on, into buffer at offset.
     Public Function Read(buffer() As Byte, offset As Integer, count As Integer) As HaspStatus
-        If Not IsLoggedIn() Then Return HaspStatus.NotLoggedIn
+        If session.memory Is Nothing Then Return HaspStatus.NotLoggedIn
         If FilePos + count > session.memory.Length Then Return HaspStatus.BeyondMemoryEnd
         Array.Copy(session.memory, FilePos, buffer, offset, count)
         Return HaspStatus.StatusOk
