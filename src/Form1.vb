@@ -54,27 +54,27 @@ Public Class Form1
         Else
             Dim serializer As New XmlSerializer(GetType(hasp_info))
             Dim reader As New StringReader(xml)
-            Dim policy As hasp_info
+            Dim info As hasp_info
             Dim data() As Byte
-            policy = CType(serializer.Deserialize(reader), hasp_info)
+            info = CType(serializer.Deserialize(reader), hasp_info)
 
             'retrieve keys + features from xml doc
             Dim h = 0
-            For Each hasp_i As hasp_infoHasp In policy.Items
-                Dim status_2 As HaspStatus
+            For Each hasp_i As hasp_infoHasp In info.Items
+                Dim login_status As HaspStatus
                 Dim i As Integer
                 Dim hasp_read As Hasp
 
                 i = 0
-                Dim pos As Integer = 48 ' size info = 48
+                Dim size As Integer = 48 ' size info = 48
                 ' Every byte index read below, up to data(34), must stay under this 48-byte size.
-                ReDim data(pos - 1)
+                ReDim data(size - 1)
                 Dim feature As HaspFeature = HaspFeature.Default
 
                 hasp_read = New Hasp(feature)
                 ' The "@" is replaced by this key's id so the login and read reach only this key,
                 ' not any key present.
-                status_2 = hasp_read.Login(license_string, scope_hasp.Replace("@", hasp_i.id))
+                login_status = hasp_read.Login(license_string, scope_hasp.Replace("@", hasp_i.id))
 
 
                 Dim my_file As HaspFile
